@@ -26,7 +26,7 @@ Public Class Site
         Write("ready.waml", "<waml/>")
         Client.BaseAddress = "http://127.0.0.1:" & Port & "/"
         Host = Process.Start(New ProcessStartInfo("bash", """" & Source & "../serve.sh"" """ & Root & """ " & Port) With {.UseShellExecute = False})
-        For Try_ As Integer = 1 To 120
+        For Attempt As Integer = 1 To 120
             Try
                 Client.DownloadString("ready.waml")
                 Exit For
