@@ -9,14 +9,15 @@ Module _common
         Dim A As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
         Dim Ns As String = "WAML"
         Try
-            Dim Stream As System.IO.Stream = A.GetManifestResourceStream(Ns & "." & Resource)
-            If Not (Stream Is Nothing) Then
-                Dim Buffer(CType(Stream.Length - 1, Integer)) As Byte
-                Stream.Read(Buffer, 0, CType(Stream.Length, Integer))
-                Return Buffer
-            Else
-                Return (BytesOf("<!--- Resource {" & Resource.ToUpper() & "} not found under " & Ns & " -->"))
-            End If
+            Using Stream As System.IO.Stream = A.GetManifestResourceStream(Ns & "." & Resource)
+                If Not (Stream Is Nothing) Then
+                    Dim Buffer(CType(Stream.Length - 1, Integer)) As Byte
+                    Stream.Read(Buffer, 0, CType(Stream.Length, Integer))
+                    Return Buffer
+                Else
+                    Return (BytesOf("<!--- Resource {" & Resource.ToUpper() & "} not found under " & Ns & " -->"))
+                End If
+            End Using
         Catch ex As Exception
             Return BytesOf(ex.ToString)
         End Try
