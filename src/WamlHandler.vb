@@ -44,16 +44,16 @@ Public Class WamlHandler
         Dim ret As String = ""
         Try
             Dim xsl As New XslCompiledTransform
-            Dim xsd As New XmlDocument
+            Dim doc As New XmlDocument
             Dim xt As XmlTextReader
             Dim ea As New XsltArgumentList()
 
             xsl.Load(AppDomain.CurrentDomain.BaseDirectory & "waml\waml.xslt")
 
-            xsd.XmlResolver = Nothing
-            xsd.Load(Path)
+            doc.XmlResolver = Nothing
+            doc.Load(Path)
 
-            Dim strRdr As New StringReader(xsd.OuterXml)
+            Dim strRdr As New StringReader(doc.OuterXml)
             xt = New XmlTextReader(strRdr)
             xt.XmlResolver = Nothing
 
